@@ -137,6 +137,7 @@ Public Class Inventory_ImportReceiveFromOrderDetail : Inherits System.Web.UI.Pag
 
     End Sub
     Protected Sub Page_Unload(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Unload
+        objCnn.Close()
     End Sub
 
     Private Shared Function HtmlCell(ByVal value As Object) As String

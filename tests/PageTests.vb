@@ -19,6 +19,14 @@ Public Class PageTests
         Return Regex.Matches(html, "<tr> <td.*?</tr>").Select(Function(m) m.Value).ToArray()
     End Function
 
+    ' Open connections of the page's database user, as MariaDB lists them.
+    Private Shared Function Connections() As Integer
+        Dim mariadb = Process.Start(New ProcessStartInfo("mariadb", "-N -e ""SELECT COUNT(*) FROM information_schema.PROCESSLIST WHERE USER='inventory'""") With {.RedirectStandardOutput = True})
+        Dim count = CInt(mariadb.StandardOutput.ReadToEnd())
+        mariadb.WaitForExit()
+        Return count
+    End Function
+
     <Fact>
     Public Sub ListsTheInvoiceLinesJoinedToMaterials()
         Dim rows = PageTests.Rows(Page("tablename=import_receivefromorder&batchnumber=T1&invoiceNumber=TINV-1"))
@@ -31,6 +39,16 @@ Public Class PageTests
         Dim unknown = rows.Single(Function(r) r.Contains(">TX9-EXT<"))
         Assert.Contains("background-color:#B60808;color:#fff;"">3.46<", unknown)
         Assert.Contains(">V<", unknown)
+    End Sub
+
+    <Fact>
+    Public Sub ClosesItsConnectionAfterEachRequest()
+        Page("tablename=import_receivefromorder&batchnumber=T1&invoiceNumber=TINV-1")
+        Dim before = Connections()
+        For i = 1 To 20
+            Page("tablename=import_receivefromorder&batchnumber=T1&invoiceNumber=TINV-1")
+        Next
+        Assert.InRange(Connections(), 0, before)
     End Sub
 
     <Fact>
