@@ -32,11 +32,9 @@ Public Class Inventory_ImportReceiveFromOrderDetail : Inherits System.Web.UI.Pag
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         objCnn = objDB.EstablishConnection()
 
-        Dim strCommand As String
         Dim dt As New DataTable
         Dim i As Integer
         Dim tablename As String = ""
-        strCommand = ""
         Dim sql As String = ""
         Dim invoice_no As String = ""
         Dim batch_no As String = ""
