@@ -79,7 +79,7 @@ Public Class Inventory_ImportReceiveFromOrderDetail : Inherits System.Web.UI.Pag
         strList.Append("<tbody>")
 
         sql = "SELECT mtp.*,mm.materialid FROM  " & tablename & "  mtp LEFT JOIN materials mm ON mtp.materialcode=mm.materialcode WHERE mtp.invoice_no='" _
-              & MySqlHelper.EscapeString(invoice_no.ToString()) & "' and batch_no='" & MySqlHelper.EscapeString(batch_no.ToString()) & "'"
+              & MySqlHelper.EscapeString(invoice_no) & "' and batch_no='" & MySqlHelper.EscapeString(batch_no) & "'"
 
         dt = objDB.List(sql, objCnn)
         rowClass = "#fff;"
@@ -139,7 +139,7 @@ Public Class Inventory_ImportReceiveFromOrderDetail : Inherits System.Web.UI.Pag
     End Sub
 
     Private Shared Function HtmlCell(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(CStr("" & value))
+        Return HttpUtility.HtmlEncode("" & value)
     End Function
 
 End Class
